@@ -1,0 +1,408 @@
+Imports EnterpriseDT.Net.Ftp
+Imports SevenZip
+Imports System.IO
+Imports System.Text
+Imports System.Runtime.InteropServices
+Imports System.Data.OleDb
+Imports MySql.Data.MySqlClient
+Imports System.Configuration.Install
+Imports System.ServiceProcess
+Imports System.Timers
+''' <summary>
+''' Uploads scanned files listed in the database, then zips and uploads the database folder, at
+''' times read from bilgi.rst next to the application.
+''' </summary>
+Public Class Form1
+
+    Dim ftpbitti As Boolean
+    Dim localyer, sqlyer, sqllocal As String
+    Dim bitir As Boolean
+    Dim zipbitti As Boolean
+    Dim list As New List(Of String)
+    Dim guncellemeyebasladaigitarih As Date
+    Public altklasor As String = ""
+    Friend WithEvents Ftp1 As New EnterpriseDT.Net.Ftp.FTPConnection
+    Public str1, str2 As String
+    Public readwrtie As Integer
+    Public strdata As StringBuilder = New StringBuilder(255)
+    ''' <summary>
+    ''' Reads and writes of bilgi.rst go through the Win32 INI functions. Every read passes size
+    ''' 100, so values longer than 99 characters are cut short.
+    ''' </summary>
+    <DllImportAttribute("Kernel32", EntryPoint:="WritePrivateProfileString", SetLastError:=True, _
+       CharSet:=CharSet.Auto, ExactSpelling:=False, _
+       CallingConvention:=CallingConvention.StdCall)> _
+    Private Shared Function WritePrivateProfileString(ByVal IpApplication As String, _
+       ByVal Ipkeyname As String, _
+       ByVal IpString As String, _
+       ByVal IpFileName As String) As Integer
+    End Function
+    <DllImport("Kernel32", EntryPoint:="GetPrivateProfileString", SetLastError:=True, _
+        CharSet:=CharSet.Auto, ExactSpelling:=False, _
+        CallingConvention:=CallingConvention.StdCall)> _
+     Private Shared Function GetPrivateProfileString(ByVal IpApplicationName As String, _
+       ByVal IpKeyName As String, ByVal IpDefault As String, _
+       ByVal IPReturnedString As System.Text.StringBuilder, _
+       ByVal nsize As Integer, ByVal IpFileName As String) As Integer
+    End Function
+
+  
+    Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
+        
+    End Sub
+    Private MyTimer As New System.Timers.Timer
+
+
+    ''' <summary>
+    ''' Each saat key must hold a zero-padded 24-hour "HH:mm" value, such as "07:05". "7:05" never
+    ''' matches, and an empty key never matches.
+    ''' </summary>
+    Sub oku()
+        Dim a1, a2, a3, a4, a5 As String
+        GetPrivateProfileString("zaman", "saat1", "", strdata, 100, ApplicationPath() + "\bilgi.rst")
+        a1 = strdata.ToString()
+
+        GetPrivateProfileString("zaman", "saat2", "", strdata, 100, ApplicationPath() + "\bilgi.rst")
+        a2 = strdata.ToString()
+
+
+        GetPrivateProfileString("zaman", "saat3", "", strdata, 100, ApplicationPath() + "\bilgi.rst")
+        a3 = strdata.ToString()
+
+
+        GetPrivateProfileString("zaman", "saat4", "", strdata, 100, ApplicationPath() + "\bilgi.rst")
+        a4 = strdata.ToString()
+
+
+        GetPrivateProfileString("zaman", "saat5", "", strdata, 100, ApplicationPath() + "\bilgi.rst")
+        a5 = strdata.ToString()
+        If a1 = Format(Hour(TimeOfDay), "00") + ":" + Format(Minute(TimeOfDay), "00") Then
+            guncellemeyap()
+        End If
+        If a2 = Format(Hour(TimeOfDay), "00") + ":" + Format(Minute(TimeOfDay), "00") Then
+            guncellemeyap()
+        End If
+        If a3 = Format(Hour(TimeOfDay), "00") + ":" + Format(Minute(TimeOfDay), "00") Then
+            guncellemeyap()
+        End If
+        If a4 = Format(Hour(TimeOfDay), "00") + ":" + Format(Minute(TimeOfDay), "00") Then
+            guncellemeyap()
+        End If
+        If a5 = Format(Hour(TimeOfDay), "00") + ":" + Format(Minute(TimeOfDay), "00") Then
+            guncellemeyap()
+        End If
+    End Sub
+    ''' <summary>
+    ''' Closing first lets repeated calls start a fresh session. This call also sets altklasor,
+    ''' which the upload paths depend on.
+    ''' </summary>
+    Function ftpbaglan() As Boolean
+        Ftp1.Close()
+        Dim ip, kull, pass As String
+        Ftp1.ConnectMode = FTPConnectMode.PASV
+        Ftp1.TransferType = FTPTransferType.BINARY
+
+        GetPrivateProfileString("ftp", "ip", "", strdata, 100, ApplicationPath() + "\bilgi.rst")
+        ip = strdata.ToString()
+
+        GetPrivateProfileString("ftp", "user", "", strdata, 100, ApplicationPath() + "\bilgi.rst")
+        kull = strdata.ToString()
+
+        GetPrivateProfileString("ftp", "pass", "", strdata, 100, ApplicationPath() + "\bilgi.rst")
+        pass = strdata.ToString()
+
+        GetPrivateProfileString("ftp", "altklasor", "", strdata, 100, ApplicationPath() + "\bilgi.rst")
+        altklasor = strdata.ToString()
+
+        Ftp1.ServerAddress = ip
+        Ftp1.ServerPort = 55700
+        Ftp1.UserName = "YOUR_FTP_USER"
+        Ftp1.Password = "YOUR_FTP_PASSWORD"
+        ftptimer.Enabled = True
+        Try
+            Ftp1.Connect()
+        Catch
+            Label1.Text = "FTP BAĞLI DEĞİL"
+            ftpbaglan = False
+            logyaz("FTP BAĞLANMADI")
+            Exit Function
+            
+        End Try
+
+        If Ftp1.IsConnected Then
+            Label1.Text = "FTP BAĞLANDI"
+            ftpbaglan = True
+            ftptimer.Enabled = False
+            logyaz("FTP BAĞLANDI")
+        Else
+            Label1.Text = "FTP BAĞLI DEĞİL"
+            ftpbaglan = False
+            logyaz("FTP BAĞLANMADI")
+        End If
+
+    End Function
+
+    Private Sub ftptimer_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ftptimer.Tick
+        ftptimer.Enabled = False
+
+    End Sub
+
+    ''' <summary>
+    ''' DoEvents keeps the form responsive while a transfer is running.
+    ''' </summary>
+    Private Sub Ftp1_BytesTransferred(ByVal sender As Object, ByVal e As EnterpriseDT.Net.Ftp.BytesTransferredEventArgs) Handles Ftp1.BytesTransferred
+        Application.DoEvents()
+    End Sub
+
+    Private Sub Ftp1_Uploaded(ByVal sender As Object, ByVal e As EnterpriseDT.Net.Ftp.FTPFileTransferEventArgs) Handles Ftp1.Uploaded
+        Application.DoEvents()
+        ftpbitti = e.Succeeded
+    End Sub
+
+    Private Sub Ftp1_Downloaded(ByVal sender As Object, ByVal e As EnterpriseDT.Net.Ftp.FTPFileTransferEventArgs) Handles Ftp1.Downloaded
+        Application.DoEvents()
+        ftpbitti = e.Succeeded
+    End Sub
+
+    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
+        guncellemeyap()
+    End Sub
+
+    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
+        bitir = True
+
+
+    End Sub
+    Sub guncellemeyap()
+        ' Stopping MyTimer keeps later ticks in the same minute from starting a second run.
+        ' MyTimer is started again only at the ends of sqlziplegonder.
+        MyTimer.Stop()
+        If (mysqlbaglan() = False) Then
+            logyaz("Mysql Bağlanmadı")
+            Exit Sub
+        End If
+        logyaz("Mysql Bağlandı")
+        If (ftpbaglan() = False) Then
+            Exit Sub
+        End If
+
+        Dim say As Long
+        Dim tarih As Date
+        GetPrivateProfileString("ftp", "local", "", strdata, 100, ApplicationPath() + "\bilgi.rst")
+        localyer = strdata.ToString()
+
+        GetPrivateProfileString("ftp", "sql", "", strdata, 100, ApplicationPath() + "\bilgi.rst")
+        sqlyer = strdata.ToString()
+
+        GetPrivateProfileString("ftp", "sqllocal", "", strdata, 100, ApplicationPath() + "\bilgi.rst")
+        sqllocal = strdata.ToString()
+
+
+
+        GetPrivateProfileString("ftp", "tarih", "", strdata, 100, ApplicationPath() + "\bilgi.rst")
+        ' The string is converted to a Date using the current culture. tarihgir writes it as
+        ' "dd.MM.yyyy".
+        tarih = strdata.ToString()
+        say = tarihsayi(tarih.Year, Format(tarih.Month, "00"), Format(tarih.Day, "00"))
+        ' The next start date is based on when the run began, not when it ended, so a run that
+        ' crosses midnight still advances by one day.
+        guncellemeyebasladaigitarih = Now
+
+        logyaz("Yedekleme Başlama")
+
+        list.Clear()
+        Try
+            com = New MySqlCommand("select * from 1_scan where guntar>=@guntar", cn)
+            com.Parameters.AddWithValue("@guntar", CStr(say))
+            rs = com.ExecuteReader()
+
+            While rs.Read
+                ' The remote name has the form kayitno_did_yer_tip_1.rst. For example, 12, 3, A, 2
+                ' gives "12_3_A_2_1.rst".
+                list.Add(rs.Item("kayitno") & "_" & rs.Item("did") & "_" & rs.Item("yer") & "_" & rs.Item("tip") & "_" & "1" & ".rst")
+            End While
+            rs.Close()
+            gonder()
+
+
+        Catch
+
+        End Try
+
+    End Sub
+    Sub gonder()
+        logyaz(list.Count)
+        For i As Object = 0 To list.Count - 1
+            Try
+                Ftp1.UploadFile(localyer + "\" + list.Item(i), "\" + altklasor + "\" + list.Item(i))
+                Application.DoEvents()
+
+            Catch
+                ' A file that fails to upload is logged and skipped, and the loop moves on to the
+                ' next one.
+                logyaz(i + 1 & "--" & list.Item(i) & "  " & Err.Number & " - " & Err.Description)
+                Continue For
+            End Try
+
+
+            ' This waits, pumping messages, until Ftp1_Uploaded sets ftpbitti.
+            Do While Not ftpbitti
+                Application.DoEvents()
+            Loop
+            logyaz(i + 1 & "--" & list.Item(i) & " Tamam")
+
+
+        Next
+        ' The database archive step runs even when some files failed to upload.
+        sqlziplegonder()
+        logyaz("Yedekleme Bitiş")
+
+
+    End Sub
+    Sub sqlziplegonder()
+
+        Dim bugun As Date = Now
+       
+        ' Day 5 of month 3 gives "05.03." followed by the year.
+        Dim sonisim As String = Format(bugun.Day, "00") & "." & Format(bugun.Month, "00") & "." & bugun.Year
+
+        ' StartStop toggles the service. This first call stops it so the folder is zipped while it
+        ' is stopped. Every exit after this point calls StartStop once more to start it again.
+        StartStop()
+        logyaz("Zip Başladı")
+        ' The 7z.dll path must be set before a SevenZipCompressor is created.
+        SevenZipBase.SetLibraryPath(Application.StartupPath + "\7z.dll")
+        Dim zips As New SevenZipCompressor
+        With zips
+
+            .ArchiveFormat = OutArchiveFormat.SevenZip
+
+            .CompressionMethod = CompressionMethod.Lzma
+
+            .CompressionMode = CompressionMode.Create
+
+            .CompressionLevel = CompressionLevel.Normal
+
+        End With
+
+        ' The archive holds 7z/LZMA data. The .zip ending is only part of the file name.
+        zips.CompressDirectory(sqlyer, sqllocal + "\" + sonisim + ".zip")
+        logyaz("Zip Bitti")
+        ' The connection is opened again after zipping before the archive is uploaded.
+        If ftpbaglan() = False Then
+            StartStop()
+            MyTimer.Start()
+            Exit Sub
+        End If
+
+        logyaz("Sql Basladı")
+        Try
+            logyaz(sqllocal + "\" + sonisim + ".zip")
+            Ftp1.UploadFile(sqllocal + "\" + sonisim + ".zip", "\" + altklasor + "\" + "sql\" + sonisim + ".zip")
+            Application.DoEvents()
+        Catch
+            logyaz("Sql hata  " & Err.Number & " - " & Err.Description)
+            StartStop()
+            MyTimer.Start()
+            Exit Sub
+        End Try
+        Do While Not ftpbitti
+            Application.DoEvents()
+        Loop
+        logyaz("Sql Gönderme Bitti")
+
+
+        Dim a As String = ApplicationPath()
+
+
+        Try
+            ' The log file is named after the current year, for example "<year>-log.txt". A
+            ' failure here is logged and the run still goes on.
+            Ftp1.UploadFile(a & "\" & Now.Year & "-" & "log.txt", "\" & altklasor & "\log\" & Now.Year & "-" & "log.txt")
+            Application.DoEvents()
+        Catch
+            logyaz("Logo Gonderme hata  " & Err.Number & " - " & Err.Description)
+        End Try
+
+        Do While Not ftpbitti
+            Application.DoEvents()
+        Loop
+        StartStop()
+
+
+        ' tarih is written only after a full run. An earlier exit keeps the old date, so the next
+        ' run selects those records again.
+        tarihgir()
+        MyTimer.Start()
+
+    End Sub
+    ''' <summary>
+    ''' Stopped or StopPending leads to Start, and any other state leads to Stop. Errors are
+    ''' ignored.
+    ''' </summary>
+    Sub StartStop()
+        Try
+            Dim ser As New ServiceController("wampmysqld")
+            If ser.Status.Equals(ServiceControllerStatus.Stopped) Or ser.Status.Equals(ServiceControllerStatus.StopPending) Then
+                logyaz("Sql Servis Start")
+                ser.Start()
+            Else
+                logyaz("Sql Servis Stop")
+                ser.Stop()
+            End If
+        Catch
+
+        End Try
+    End Sub
+    Sub tarihgir()
+
+        Dim bugun As Date = DateAdd("d", 1, guncellemeyebasladaigitarih)
+        Dim sonisim As String = Format(bugun.Day, "00") & "." & Format(bugun.Month, "00") & "." & bugun.Year
+        WritePrivateProfileString("ftp", "tarih", sonisim, ApplicationPath() + "\bilgi.rst")
+    End Sub
+
+
+    Private Sub Form1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        AddHandler MyTimer.Elapsed, AddressOf OnTimedEvent
+       
+        MyTimer.Interval = 10000
+        MyTimer.Enabled = True
+        baglantitesti()
+    End Sub
+    ''' <summary>
+    ''' MyTimer has no SynchronizingObject, so this handler runs on a thread-pool thread rather than
+    ''' the UI thread.
+    ''' </summary>
+    Private Sub OnTimedEvent(ByVal source As Object, ByVal e As      _
+      System.Timers.ElapsedEventArgs)
+       
+      
+        oku()
+    End Sub
+    ''' <summary>
+    ''' This is a startup check only. The FTP session is closed again after it connects.
+    ''' </summary>
+    Sub baglantitesti()
+        If (mysqlbaglan() = False) Then
+            logyaz("Mysql Testi Bağlanmadı")
+        Else
+            logyaz("Mysql Testi Bağlandı")
+        End If
+
+
+        If ftpbaglan() Then
+            logyaz("Ftp Testi Bağlandı")
+            Ftp1.Close()
+
+        Else
+            logyaz("Ftp Testi Bağlanmadı")
+        End If
+
+    End Sub
+
+   
+    
+    Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
+       
+    End Sub
+End Class
