@@ -35,7 +35,6 @@ Module Module1
         Try
             Dim dizinyol As String
             dizinyol = ApplicationPath()
-            MsgBox(dizinyol)
             IO.File.Delete(dizinyol & "\" & Now.Year & "-log.txt")
         Catch ex As Exception
         End Try
