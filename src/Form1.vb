@@ -177,6 +177,7 @@ Public Class Form1
         ' Stopping MyTimer keeps later ticks in the same minute from starting a second run.
         ' MyTimer is started again only at the ends of sqlziplegonder.
         MyTimer.Stop()
+        bitir = False
         If (mysqlbaglan() = False) Then
             logyaz("Mysql Bağlanmadı")
             Exit Sub
@@ -233,6 +234,12 @@ Public Class Form1
     Sub gonder()
         logyaz(list.Count)
         For i As Object = 0 To list.Count - 1
+            ' STOP (Button2) ends the run before the next file, as the other early exits do.
+            If bitir Then
+                logyaz("Yedekleme Durduruldu")
+                MyTimer.Start()
+                Exit Sub
+            End If
             Try
                 Ftp1.UploadFile(localyer + "\" + list.Item(i), "\" + altklasor + "\" + list.Item(i))
                 Application.DoEvents()
