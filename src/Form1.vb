@@ -410,6 +410,11 @@ Public Class Form1
    
     
     Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
-       
+        ' Installs this program as a service through its ProjectInstaller, as installutil does.
+        Dim kurulum As New ProjectInstaller
+        kurulum.Context = New InstallContext(Nothing, {"/assemblypath=" & GetType(Form1).Assembly.Location})
+        Dim durum As New Hashtable
+        kurulum.Install(durum)
+        kurulum.Commit(durum)
     End Sub
 End Class
