@@ -59,6 +59,8 @@ Public Class Form1
     ''' </summary>
     Sub oku()
         Dim a1, a2, a3, a4, a5 As String
+        ' A run that began in this minute is not started again by a later tick of the same minute.
+        If Format(guncellemeyebasladaigitarih, "yyyyMMddHHmm") = Format(Now, "yyyyMMddHHmm") Then Exit Sub
         GetPrivateProfileString("zaman", "saat1", "", strdata, 100, ApplicationPath() + "\bilgi.rst")
         a1 = strdata.ToString()
 
@@ -174,8 +176,8 @@ Public Class Form1
 
     End Sub
     Sub guncellemeyap()
-        ' Stopping MyTimer keeps later ticks in the same minute from starting a second run.
-        ' MyTimer is started again only at the ends of sqlziplegonder.
+        ' Stopping MyTimer keeps ticks during the run from starting a second run, and oku skips
+        ' the rest of the minute. MyTimer is started again only at the ends of the run.
         MyTimer.Stop()
         bitir = False
         If (mysqlbaglan() = False) Then

@@ -154,16 +154,23 @@ Public Class Form1Tests
         Assert.Equal(yarin, Tarih())
     End Sub
 
+    Private Function Calismalar() As Integer
+        Return Log().Split({"Yedekleme Başlama"}, StringSplitOptions.None).Length - 1
+    End Function
+
     <Fact>
-    Public Sub ScheduleRunsOnlyAtMatchingTime()
-        If Now.Second > 50 Then Thread.Sleep((61 - Now.Second) * 1000)
-        Bilgi(saat1:=Format(Now, "HH:mm"))
-        form.Invoke(Sub() form.oku())
-        Assert.Single(Log().Split({"Yedekleme Başlama"}, StringSplitOptions.None).Skip(1))
-        Assert.Equal(yarin, Tarih())
+    Public Sub ScheduleRunsOnceAtMatchingTime()
+        ' A minute in which no earlier test has started a run.
+        Thread.Sleep((60 - Now.Second) * 1000)
         Bilgi(saat1:=Format(Now.AddMinutes(30), "HH:mm"))
         form.Invoke(Sub() form.oku())
-        Assert.Equal(bugun, Tarih())
+        Assert.Equal(0, Calismalar())
+        Bilgi(saat1:=Format(Now, "HH:mm"))
+        form.Invoke(Sub() form.oku())
+        Assert.Equal(1, Calismalar())
+        Assert.Equal(yarin, Tarih())
+        form.Invoke(Sub() form.oku())
+        Assert.Equal(1, Calismalar())
     End Sub
 
     <Fact>
