@@ -177,15 +177,20 @@ Public Class Form1
     End Sub
     Sub guncellemeyap()
         ' Stopping MyTimer keeps ticks during the run from starting a second run, and oku skips
-        ' the rest of the minute. MyTimer is started again only at the ends of the run.
+        ' the rest of the minute. MyTimer is started again at each end of the run.
         MyTimer.Stop()
         bitir = False
+        ' The next start date is based on when the run began, not when it ended, so a run that
+        ' crosses midnight still advances by one day.
+        guncellemeyebasladaigitarih = Now
         If (mysqlbaglan() = False) Then
             logyaz("Mysql Bağlanmadı")
+            MyTimer.Start()
             Exit Sub
         End If
         logyaz("Mysql Bağlandı")
         If (ftpbaglan() = False) Then
+            MyTimer.Start()
             Exit Sub
         End If
 
@@ -203,13 +208,10 @@ Public Class Form1
 
 
         GetPrivateProfileString("ftp", "tarih", "", strdata, 100, ApplicationPath() + "\bilgi.rst")
-        ' The string is converted to a Date using the current culture. tarihgir writes it as
-        ' "dd.MM.yyyy".
-        tarih = strdata.ToString()
+        ' tarihgir writes tarih as "dd.MM.yyyy". An empty tarih, before the first full run, leaves
+        ' tarih at its default, so every record is selected.
+        Date.TryParseExact(strdata.ToString(), "dd.MM.yyyy", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, tarih)
         say = tarihsayi(tarih.Year, Format(tarih.Month, "00"), Format(tarih.Day, "00"))
-        ' The next start date is based on when the run began, not when it ended, so a run that
-        ' crosses midnight still advances by one day.
-        guncellemeyebasladaigitarih = Now
 
         logyaz("Yedekleme Başlama")
 
@@ -229,7 +231,8 @@ Public Class Form1
 
 
         Catch
-
+            logyaz("Yedekleme hata  " & Err.Number & " - " & Err.Description)
+            MyTimer.Start()
         End Try
 
     End Sub
@@ -243,6 +246,7 @@ Public Class Form1
                 Exit Sub
             End If
             Try
+                ftpbitti = False
                 Ftp1.UploadFile(localyer + "\" + list.Item(i), "\" + altklasor + "\" + list.Item(i))
                 Application.DoEvents()
 
@@ -254,7 +258,7 @@ Public Class Form1
             End Try
 
 
-            ' This waits, pumping messages, until Ftp1_Uploaded sets ftpbitti.
+            ' This waits, pumping messages, until Ftp1_Uploaded sets ftpbitti for this upload.
             Do While Not ftpbitti
                 Application.DoEvents()
             Loop
@@ -275,9 +279,9 @@ Public Class Form1
         ' Day 5 of month 3 gives "05.03." followed by the year.
         Dim sonisim As String = Format(bugun.Day, "00") & "." & Format(bugun.Month, "00") & "." & bugun.Year
 
-        ' StartStop toggles the service. This first call stops it so the folder is zipped while it
-        ' is stopped. Every exit after this point calls StartStop once more to start it again.
-        StartStop()
+        ' StartStop(False) stops the service, so the folder is zipped while it is stopped. Every exit
+        ' after this point calls StartStop once more to start it again.
+        StartStop(False)
         logyaz("Zip Başladı")
         ' The 7z.dll path must be set before a SevenZipCompressor is created.
         SevenZipBase.SetLibraryPath(Application.StartupPath + "\7z.dll")
@@ -295,7 +299,14 @@ Public Class Form1
         End With
 
         ' The archive holds 7z/LZMA data. The .zip ending is only part of the file name.
-        zips.CompressDirectory(sqlyer, sqllocal + "\" + sonisim + ".zip")
+        Try
+            zips.CompressDirectory(sqlyer, sqllocal + "\" + sonisim + ".zip")
+        Catch
+            logyaz("Zip hata  " & Err.Number & " - " & Err.Description)
+            StartStop()
+            MyTimer.Start()
+            Exit Sub
+        End Try
         logyaz("Zip Bitti")
         ' The connection is opened again after zipping before the archive is uploaded.
         If ftpbaglan() = False Then
@@ -307,6 +318,7 @@ Public Class Form1
         logyaz("Sql Basladı")
         Try
             logyaz(sqllocal + "\" + sonisim + ".zip")
+            ftpbitti = False
             Ftp1.UploadFile(sqllocal + "\" + sonisim + ".zip", "\" + altklasor + "\" + "sql\" + sonisim + ".zip")
             Application.DoEvents()
         Catch
@@ -327,15 +339,16 @@ Public Class Form1
         Try
             ' The log file is named after the current year, for example "<year>-log.txt". A
             ' failure here is logged and the run still goes on.
+            ftpbitti = False
             Ftp1.UploadFile(a & "\" & Now.Year & "-" & "log.txt", "\" & altklasor & "\log\" & Now.Year & "-" & "log.txt")
             Application.DoEvents()
+            Do While Not ftpbitti
+                Application.DoEvents()
+            Loop
         Catch
             logyaz("Logo Gonderme hata  " & Err.Number & " - " & Err.Description)
         End Try
 
-        Do While Not ftpbitti
-            Application.DoEvents()
-        Loop
         StartStop()
 
 
@@ -346,21 +359,22 @@ Public Class Form1
 
     End Sub
     ''' <summary>
-    ''' Stopped or StopPending leads to Start, and any other state leads to Stop. Errors are
-    ''' ignored.
+    ''' baslat True starts the service; False stops it and waits until it has stopped. Errors are
+    ''' logged.
     ''' </summary>
-    Sub StartStop()
+    Sub StartStop(Optional ByVal baslat As Boolean = True)
         Try
             Dim ser As New ServiceController("wampmysqld")
-            If ser.Status.Equals(ServiceControllerStatus.Stopped) Or ser.Status.Equals(ServiceControllerStatus.StopPending) Then
+            If baslat Then
                 logyaz("Sql Servis Start")
                 ser.Start()
             Else
                 logyaz("Sql Servis Stop")
                 ser.Stop()
+                ser.WaitForStatus(ServiceControllerStatus.Stopped)
             End If
         Catch
-
+            logyaz("Sql Servis hata  " & Err.Number & " - " & Err.Description)
         End Try
     End Sub
     Sub tarihgir()
@@ -374,13 +388,14 @@ Public Class Form1
     Private Sub Form1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         AddHandler MyTimer.Elapsed, AddressOf OnTimedEvent
        
+        MyTimer.SynchronizingObject = Me
         MyTimer.Interval = 10000
         MyTimer.Enabled = True
         baglantitesti()
     End Sub
     ''' <summary>
-    ''' MyTimer has no SynchronizingObject, so this handler runs on a thread-pool thread rather than
-    ''' the UI thread.
+    ''' MyTimer's SynchronizingObject is the form, so this handler runs on the UI thread, as
+    ''' BAŞLA does.
     ''' </summary>
     Private Sub OnTimedEvent(ByVal source As Object, ByVal e As      _
       System.Timers.ElapsedEventArgs)

@@ -4,8 +4,12 @@ Public Class Service1
         ' Deletes this year's log first, so each start writes a fresh file.
         logsil()
         logyaz("Program açıldı")
-        Dim referansForm As New Form1()
-        referansForm.Show()
+        ' The form runs on a thread of its own with a message loop, so its window, buttons and
+        ' timers work; the thread ends with the service.
+        Dim ekran As New Threading.Thread(Sub() Application.Run(New Form1()))
+        ekran.IsBackground = True
+        ekran.SetApartmentState(Threading.ApartmentState.STA)
+        ekran.Start()
 
     End Sub
 

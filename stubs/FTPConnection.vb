@@ -60,21 +60,27 @@ Namespace EnterpriseDT.Net.Ftp
         End Sub
 
         ''' <summary>
-        ''' Sends localPath to remoteFile, whose folders may be separated by "\".
+        ''' Sends localPath to remoteFile, whose folders may be separated by "\". Uploaded tells
+        ''' whether the transfer succeeded; a failed transfer is then thrown.
         ''' </summary>
         Public Sub UploadFile(ByVal localPath As String, ByVal remoteFile As String)
             If Not connected Then Throw New InvalidOperationException("FTP not connected")
-            Dim req As FtpWebRequest = Request(remoteFile, WebRequestMethods.Ftp.UploadFile)
-            Using source As FileStream = File.OpenRead(localPath), target As Stream = req.GetRequestStream()
-                Dim buffer(65535) As Byte
-                Dim count As Integer = source.Read(buffer, 0, buffer.Length)
-                Do While count > 0
-                    target.Write(buffer, 0, count)
-                    RaiseEvent BytesTransferred(Me, New BytesTransferredEventArgs())
-                    count = source.Read(buffer, 0, buffer.Length)
-                Loop
-            End Using
-            req.GetResponse().Close()
+            Try
+                Dim req As FtpWebRequest = Request(remoteFile, WebRequestMethods.Ftp.UploadFile)
+                Using source As FileStream = File.OpenRead(localPath), target As Stream = req.GetRequestStream()
+                    Dim buffer(65535) As Byte
+                    Dim count As Integer = source.Read(buffer, 0, buffer.Length)
+                    Do While count > 0
+                        target.Write(buffer, 0, count)
+                        RaiseEvent BytesTransferred(Me, New BytesTransferredEventArgs())
+                        count = source.Read(buffer, 0, buffer.Length)
+                    Loop
+                End Using
+                req.GetResponse().Close()
+            Catch
+                RaiseEvent Uploaded(Me, New FTPFileTransferEventArgs(False))
+                Throw
+            End Try
             RaiseEvent Uploaded(Me, New FTPFileTransferEventArgs(True))
         End Sub
 

@@ -6,7 +6,8 @@ Imports Xunit
 
 ''' <summary>
 ''' One Form1 for all tests, shown with a message loop on a thread of its own, as the service
-''' shows it; tests act on it through Invoke.
+''' shows it; tests act on it through Invoke. Touching a control from another thread throws, as
+''' it does under a debugger.
 ''' </summary>
 Public Class FormFixture
     Implements IDisposable
@@ -14,12 +15,14 @@ Public Class FormFixture
     Public Form As Form1
 
     Public Sub New()
+        Control.CheckForIllegalCrossThreadCalls = True
         Dim shown As New ManualResetEvent(False)
         Dim ui As New Thread(Sub()
                                  Form = New Form1()
                                  AddHandler Form.Shown, Sub() shown.Set()
                                  Application.Run(Form)
                              End Sub)
+        ui.IsBackground = True
         ui.Start()
         shown.WaitOne()
     End Sub
@@ -58,11 +61,12 @@ Public Class Form1Tests
         Bilgi()
     End Sub
 
-    Private Sub Bilgi(Optional ByVal ip As String = "127.0.0.1", Optional ByVal saat1 As String = "")
-        File.WriteAllText(Path.Combine(programDir, "bilgi.rst"), String.Join(vbLf,
+    Private Sub Bilgi(Optional ByVal ip As String = "127.0.0.1", Optional ByVal saat1 As String = "",
+                      Optional ByVal tarih As String = Nothing, Optional ByVal dizin As String = Nothing)
+        File.WriteAllText(Path.Combine(If(dizin, programDir), "bilgi.rst"), String.Join(vbLf,
             "[zaman]", "saat1=" & saat1, "saat2=", "saat3=", "saat4=", "saat5=",
             "[ftp]", "ip=" & ip, "altklasor=yedek", "local=" & Path.Combine(work, "local"),
-            "sql=" & Path.Combine(work, "sql"), "sqllocal=" & Path.Combine(work, "sqllocal"), "tarih=" & bugun, ""))
+            "sql=" & Path.Combine(work, "sql"), "sqllocal=" & Path.Combine(work, "sqllocal"), "tarih=" & If(tarih, bugun), ""))
     End Sub
 
     Private Function Tarih() As String
@@ -87,8 +91,9 @@ Public Class Form1Tests
         Return isim
     End Function
 
-    Private Function Log() As String
-        Return If(File.Exists(logFile), File.ReadAllText(logFile), "")
+    Private Function Log(Optional ByVal dizin As String = Nothing) As String
+        Dim dosya As String = If(dizin Is Nothing, logFile, Path.Combine(dizin, Now.Year & "-log.txt"))
+        Return If(File.Exists(dosya), File.ReadAllText(dosya), "")
     End Function
 
     Private Function Gonderildi(ByVal isim As String) As Boolean
@@ -99,22 +104,40 @@ Public Class Form1Tests
         form.Invoke(Sub() form.Button1.PerformClick())
     End Sub
 
-    <Fact>
-    Public Sub ServiceStartChecksConnectionsAndStopLogs()
-        File.WriteAllText(logFile, "eski kayit" & vbLf)
-        Dim service As Process = Process.Start(New ProcessStartInfo("mono-service",
-            "--no-daemon -l:" & Path.Combine(work, "lock") & " """ & GetType(Form1).Assembly.Location & """") With {.UseShellExecute = False})
-        Dim bekle As Stopwatch = Stopwatch.StartNew()
-        Do Until Log().Contains("Ftp Testi") OrElse bekle.Elapsed.TotalSeconds > 60
+    ''' <summary>
+    ''' Waits, while the run goes on, until the log holds metin or a minute has passed.
+    ''' </summary>
+    Private Sub Bekle(ByVal metin As String, Optional ByVal dizin As String = Nothing)
+        Dim sure As Stopwatch = Stopwatch.StartNew()
+        Do Until Log(dizin).Contains(metin) OrElse sure.Elapsed.TotalSeconds > 60
             Thread.Sleep(200)
         Loop
+    End Sub
+
+    <Fact>
+    Public Sub ServiceStartChecksConnectionsRunsOnScheduleAndStopLogs()
+        ' A copy of the program with bilgi.rst of its own, so the fixture's form does not run too.
+        Dim servis As String = Path.Combine(work, "servis")
+        Directory.CreateDirectory(servis)
+        For Each dosya As String In Directory.GetFiles(programDir)
+            File.Copy(dosya, Path.Combine(servis, Path.GetFileName(dosya)))
+        Next
+        File.WriteAllText(Path.Combine(servis, Now.Year & "-log.txt"), "eski kayit" & vbLf)
+        If Now.Second > 40 Then Thread.Sleep((60 - Now.Second) * 1000)
+        Bilgi(saat1:=Format(Now, "HH:mm"), dizin:=servis)
+        Dim isim As String = Kayit(1, Today)
+        Dim service As Process = Process.Start(New ProcessStartInfo("mono-service",
+            "--no-daemon -l:" & Path.Combine(work, "lock") & " """ & Path.Combine(servis, "MITEVIO.exe") & """") With {.UseShellExecute = False})
+        Bekle("Yedekleme Bitiş", servis)
         Process.Start("kill", "-TERM " & service.Id).WaitForExit()
         Assert.True(service.WaitForExit(30000))
-        Dim satirlar As String = Log()
+        Dim satirlar As String = Log(servis)
         Assert.DoesNotContain("eski kayit", satirlar)
         Assert.Contains("Program açıldı", satirlar)
         Assert.Contains("Mysql Testi Bağlandı", satirlar)
         Assert.Contains("Ftp Testi Bağlandı", satirlar)
+        Assert.Contains("Yedekleme Bitiş", satirlar)
+        Assert.True(Gonderildi(isim))
         Assert.Contains("Program Kapandı", satirlar)
     End Sub
 
@@ -154,19 +177,61 @@ Public Class Form1Tests
         Assert.Equal(yarin, Tarih())
     End Sub
 
+    <Fact>
+    Public Sub BaslaWithEmptyTarihSendsEveryRecord()
+        Bilgi(tarih:="")
+        Dim eski As String = Kayit(1, Today.AddYears(-3))
+        Basla()
+        Assert.True(Gonderildi(eski))
+        Assert.Equal(yarin, Tarih())
+    End Sub
+
+    <Fact>
+    Public Sub ZipOrLogUploadFailureStillEndsRun()
+        Directory.Delete(Path.Combine(work, "sql"))
+        Basla()
+        Assert.Contains("Sql Servis Start", Log().Split({"Zip hata"}, StringSplitOptions.None)(1))
+        Assert.False(Gonderildi(Path.Combine("sql", bugun & ".zip")))
+        Assert.Equal(bugun, Tarih())
+
+        Directory.CreateDirectory(Path.Combine(work, "sql"))
+        Directory.Delete(Path.Combine(yedek, "log"))
+        Try
+            Dim run As IAsyncResult = form.BeginInvoke(Sub() form.Button1.PerformClick())
+            Assert.True(run.AsyncWaitHandle.WaitOne(60000))
+        Finally
+            Directory.CreateDirectory(Path.Combine(yedek, "log"))
+        End Try
+        Assert.Contains("Logo Gonderme hata", Log())
+        Assert.True(Gonderildi(Path.Combine("sql", bugun & ".zip")))
+        Assert.Equal(yarin, Tarih())
+    End Sub
+
     Private Function Calismalar() As Integer
         Return Log().Split({"Yedekleme Başlama"}, StringSplitOptions.None).Length - 1
     End Function
 
     <Fact>
-    Public Sub ScheduleRunsOnceAtMatchingTime()
-        ' A minute in which no earlier test has started a run.
+    Public Sub ScheduleRunsOnceAtMatchingTimeAfterFailedRuns()
+        Sql("rename table 1_scan to 1_scan_yok")
+        Try
+            Basla()
+        Finally
+            Sql("rename table 1_scan_yok to 1_scan")
+        End Try
+        Assert.Contains("Yedekleme hata", Log())
+        File.Delete(logFile)
+        ' Minutes in which no earlier test has started a run; in the first the FTP server is down.
         Thread.Sleep((60 - Now.Second) * 1000)
+        Bilgi(ip:="127.0.0.2", saat1:=Format(Now, "HH:mm"))
+        Bekle("FTP BAĞLANMADI")
+        Assert.Equal("FTP BAĞLI DEĞİL", form.Label1.Text)
         Bilgi(saat1:=Format(Now.AddMinutes(30), "HH:mm"))
         form.Invoke(Sub() form.oku())
         Assert.Equal(0, Calismalar())
+        Thread.Sleep((60 - Now.Second) * 1000)
         Bilgi(saat1:=Format(Now, "HH:mm"))
-        form.Invoke(Sub() form.oku())
+        Bekle("Yedekleme Bitiş")
         Assert.Equal(1, Calismalar())
         Assert.Equal(yarin, Tarih())
         form.Invoke(Sub() form.oku())
