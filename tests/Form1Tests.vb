@@ -92,7 +92,7 @@ Public Class Form1Tests
     End Function
 
     Private Function Log(Optional ByVal dizin As String = Nothing) As String
-        Dim dosya As String = If(dizin Is Nothing, logFile, Path.Combine(dizin, Now.Year & "-log.txt"))
+        Dim dosya As String = Path.Combine(If(dizin, programDir), Now.Year & "-log.txt")
         Return If(File.Exists(dosya), File.ReadAllText(dosya), "")
     End Function
 
