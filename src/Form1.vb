@@ -238,7 +238,7 @@ Public Class Form1
     End Sub
     Sub gonder()
         logyaz(list.Count)
-        For i As Object = 0 To list.Count - 1
+        For i As Integer = 0 To list.Count - 1
             ' STOP (Button2) ends the run before the next file, as the other early exits do.
             If bitir Then
                 logyaz("Yedekleme Durduruldu")
