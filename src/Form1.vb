@@ -333,14 +333,11 @@ Public Class Form1
         logyaz("Sql Gönderme Bitti")
 
 
-        Dim a As String = ApplicationPath()
-
-
         Try
             ' The log file is named after the current year, for example "<year>-log.txt". A
             ' failure here is logged and the run still goes on.
             ftpbitti = False
-            Ftp1.UploadFile(a & "\" & Now.Year & "-" & "log.txt", "\" & altklasor & "\log\" & Now.Year & "-" & "log.txt")
+            Ftp1.UploadFile(ApplicationPath() & "\" & Now.Year & "-" & "log.txt", "\" & altklasor & "\log\" & Now.Year & "-" & "log.txt")
             Application.DoEvents()
             Do While Not ftpbitti
                 Application.DoEvents()

@@ -20,11 +20,9 @@ Module Module1
         sayitarih = Mid(data, 7, 2) & "." & Mid(data, 5, 2) & "." & Mid(data, 1, 4)
     End Function
     Sub logyaz(logtex)
-        Dim dizinyol As String
-        dizinyol = ApplicationPath()
         Try
             ' One file per year; file errors are swallowed here.
-            Dim txt As IO.StreamWriter = IO.File.AppendText(dizinyol & "\" & Now.Year & "-log.txt")
+            Dim txt As IO.StreamWriter = IO.File.AppendText(ApplicationPath() & "\" & Now.Year & "-log.txt")
             txt.WriteLine(Now & "  " & logtex)
             txt.Flush()
             txt.Close()
@@ -33,9 +31,7 @@ Module Module1
     End Sub
     Sub logsil()
         Try
-            Dim dizinyol As String
-            dizinyol = ApplicationPath()
-            IO.File.Delete(dizinyol & "\" & Now.Year & "-log.txt")
+            IO.File.Delete(ApplicationPath() & "\" & Now.Year & "-log.txt")
         Catch ex As Exception
         End Try
     End Sub
