@@ -177,7 +177,7 @@ Public Class Form1
     End Sub
     Sub guncellemeyap()
         ' Stopping MyTimer keeps ticks during the run from starting a second run, and oku skips
-        ' the rest of the minute. MyTimer is started again at each end of the run.
+        ' the rest of the minute. MyTimer is started again in this Sub once the run has ended.
         MyTimer.Stop()
         bitir = False
         ' The next start date is based on when the run began, not when it ended, so a run that
@@ -232,8 +232,8 @@ Public Class Form1
 
         Catch
             logyaz("Yedekleme hata  " & Err.Number & " - " & Err.Description)
-            MyTimer.Start()
         End Try
+        MyTimer.Start()
 
     End Sub
     Sub gonder()
@@ -242,7 +242,6 @@ Public Class Form1
             ' STOP (Button2) ends the run before the next file, as the other early exits do.
             If bitir Then
                 logyaz("Yedekleme Durduruldu")
-                MyTimer.Start()
                 Exit Sub
             End If
             Try
@@ -304,14 +303,12 @@ Public Class Form1
         Catch
             logyaz("Zip hata  " & Err.Number & " - " & Err.Description)
             StartStop()
-            MyTimer.Start()
             Exit Sub
         End Try
         logyaz("Zip Bitti")
         ' The connection is opened again after zipping before the archive is uploaded.
         If ftpbaglan() = False Then
             StartStop()
-            MyTimer.Start()
             Exit Sub
         End If
 
@@ -324,7 +321,6 @@ Public Class Form1
         Catch
             logyaz("Sql hata  " & Err.Number & " - " & Err.Description)
             StartStop()
-            MyTimer.Start()
             Exit Sub
         End Try
         Do While Not ftpbitti
@@ -352,7 +348,6 @@ Public Class Form1
         ' tarih is written only after a full run. An earlier exit keeps the old date, so the next
         ' run selects those records again.
         tarihgir()
-        MyTimer.Start()
 
     End Sub
     ''' <summary>
